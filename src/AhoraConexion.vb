@@ -298,7 +298,7 @@ Public Class AhoraConexion
         End Try
     End Function
 
-    Public Function OpenDataTable(ByVal aSQL As String, ByRef aErr As String) As DataTable
+    Public Function OpenDataTable(ByVal aSQL As String, Optional ByRef aErr As String = Nothing) As DataTable
         Dim lDA As SqlDataAdapter = Nothing
         Dim lCmd As SqlCommand = Nothing
         Try

@@ -9,5 +9,8 @@ Public Class Registro
     Public FicheroEmail As String
     Public Objeto As String
     Public Descrip As String
+    Public EMail As String
+    Public EMail_CC As String
+    Public EMail_CCO As String
 
 End Class

@@ -150,7 +150,7 @@ Public Class eFactura_Config
 
             cboEmpresa.ValueMember = "Id"
             cboEmpresa.DisplayMember = "Descrip"
-            cboEmpresa.SelectedValue = General.DameValorNodo("IdEmpresa")
+            cboEmpresa.SelectedValue = CInt(General.DameValorNodo("IdEmpresa"))
 
             Dim rsDelegacion As DataTable = Nothing
 
@@ -165,7 +165,7 @@ Public Class eFactura_Config
             cboDelegacion.DataSource = rsDelegacion
             cboDelegacion.ValueMember = "Id"
             cboDelegacion.DisplayMember = "Descrip"
-            cboDelegacion.SelectedValue = General.DameValorNodo("IdDelegacion")
+            cboDelegacion.SelectedValue = CInt(General.DameValorNodo("IdDelegacion"))
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "CargaCombo")
@@ -215,7 +215,7 @@ Public Class eFactura_Config
                     cboDelegacion.DataSource = rsDelegacion
                     cboDelegacion.ValueMember = "Id"
                     cboDelegacion.DisplayMember = "Descrip"
-                    cboDelegacion.SelectedValue = General.DameValorNodo("IdDelegacion")
+                    cboDelegacion.SelectedValue = CInt(General.DameValorNodo("IdDelegacion"))
                 End If
             End If
 

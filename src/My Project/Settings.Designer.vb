@@ -42,7 +42,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("FACTURAS")> _
         Public Property FormDefecto() As String
             Get
                 Return CType(Me("FormDefecto"), String)

@@ -60,7 +60,7 @@ Public Class Procesos
             AnadeDirecciones(oMensaje.CC, aRegistro.EMail_CC)
             AnadeDirecciones(oMensaje.Bcc, aRegistro.EMail_CCO)
             oMensaje.Subject = aRegistro.Descrip
-            If aRegistro.FicheroEmail <> "" Then oMensaje.Body = IO.File.ReadAllText(aRegistro.FicheroEmail)
+            oMensaje.Body = If(aRegistro.FicheroEmail <> "", IO.File.ReadAllText(aRegistro.FicheroEmail), "")
             If aRegistro.FicheroDocumento <> "" Then oMensaje.Attachments.Add(New Attachment(aRegistro.FicheroDocumento))
 
             Using oSmtp As New SmtpClient()

@@ -33,7 +33,7 @@ Public Class Seleccion_Firma
 
         ' Carga de los certificados del sistema
         CargaCertificados(Firma)
-        ' Blocks until the form is disposed by one of its buttons.
+        ' Blocks until one of its buttons closes the form.
         Me.ShowDialog()
 
     End Sub
@@ -76,7 +76,7 @@ Public Class Seleccion_Firma
     End Sub
 
     Private Sub cmdCerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCerrar.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub CmdAsignar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAsignar.Click
@@ -115,7 +115,7 @@ Public Class Seleccion_Firma
             Exit Sub
         End If
 
-        Me.Dispose()
+        Me.Close()
 
     End Sub
 
@@ -160,6 +160,6 @@ Public Class Seleccion_Firma
             Exit Sub
         End If
 
-        Me.Dispose()
+        Me.Close()
     End Sub
 End Class

@@ -90,7 +90,9 @@ Namespace SBWinCertStorage
         Friend Sub Lee(aNombres As IEnumerable(Of String))
             pCertificados.Clear()
             For Each sNombre As String In aNombres
-                Dim oStore As New X509Store(sNombre, StoreLocation.CurrentUser)
+                ' Windows' store names take no case; Mono's are folders named as StoreName's members.
+                Dim lNombre As StoreName
+                Dim oStore As X509Store = If([Enum].TryParse(sNombre, True, lNombre), New X509Store(lNombre, StoreLocation.CurrentUser), New X509Store(sNombre, StoreLocation.CurrentUser))
                 oStore.Open(OpenFlags.ReadOnly)
                 For Each oCert As X509Certificate2 In oStore.Certificates
                     Dim oCertificado As New SBX509.TElX509Certificate With {.ValidTo = oCert.NotAfter}

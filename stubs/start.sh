@@ -4,12 +4,14 @@
 # that src/App.config names and the schema of erp.sql; the SQL Server stand-in (SqlServer/) in
 # front of it on the port of the Server setting; and the mail server (Debian's python3-aiosmtpd)
 # on the host and port of the mailSettings section, keeping what it receives in $ERP_DATA/mail.
+# It also registers the service of the ServiceName setting, stopped, with the service stand-in
+# when that one is not registered yet.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 data=${ERP_DATA:-$HOME/.local/share/erp-standins}
 config="$here/../src/App.config"
 setting() { sed -n "/<setting name=\"$1\"/{n;s/.*<value>\(.*\)<\/value>.*/\1/p}" "$config"; }
-server=$(setting Server); bbdd=$(setting BBDD); user=$(setting User); password=$(setting Password)
+service=$(setting ServiceName); server=$(setting Server); bbdd=$(setting BBDD); user=$(setting User); password=$(setting Password)
 smtp_host=$(sed -n 's/.*<network host="\([^"]*\)".*/\1/p' "$config")
 smtp_port=$(sed -n 's/.*<network .*port="\([0-9]*\)".*/\1/p' "$config")
 tds_host=${server%,*}; tds_port=${server##*,}
@@ -44,4 +46,6 @@ if ! listening "$smtp_host" "$smtp_port"; then
   nohup /usr/bin/python3 -m aiosmtpd -n -l "$smtp_host:$smtp_port" -c aiosmtpd.handlers.Mailbox "$data/mail" >"$data/mail.log" 2>&1 &
   wait_for listening "$smtp_host" "$smtp_port"
 fi
+services="${XDG_DATA_HOME:-$HOME/.local/share}/services.txt"
+grep -qs "^$service=" "$services" || { mkdir -p "$(dirname "$services")"; printf "\n%s=Stopped\n" "$service" >>"$services"; }
 echo "stand-ins running: SQL Server on $server (MariaDB on 127.0.0.1:$mariadb_port), mail on $smtp_host:$smtp_port"

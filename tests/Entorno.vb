@@ -10,7 +10,7 @@ Imports System.ServiceProcess
 ''' ServiceName setting registered, stopped, with the service stand-in.
 ''' </summary>
 Public MustInherit Class Entorno
-    Protected Const Filas As String =
+    Protected Const FilasIniciales As String =
         "DELETE FROM Lornevan_Configuracion; DELETE FROM eFactura_Objetos_Configuracion; DELETE FROM Envios_Mail_Pendientes; " &
         "DELETE FROM Envios_Mail_Pendientes_Errores; DELETE FROM Empresa; DELETE FROM Delegaciones; " &
         "INSERT INTO Lornevan_Configuracion VALUES ('ENVIO_CORREO_AUTOMATICO', -1, 'ON'), ('SERVIDOR_SERVICIO', -1, ''); " &
@@ -30,7 +30,7 @@ Public MustInherit Class Entorno
         File.WriteAllText(ServiceController.Fichero, General.DameValorNodo("ServiceName") & "=Stopped")
         My.Settings.FormDefecto = "FACTURAS"
         Dim oCn As AhoraConexion = Conecta()
-        Assert.True(oCn.ExecuteSql(Filas))
+        Assert.True(oCn.ExecuteSql(FilasIniciales))
         oCn.Desconectar("")
     End Sub
 

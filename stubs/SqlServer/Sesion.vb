@@ -29,10 +29,6 @@ Class Sesion
                     Case &H10 : If Not Login(lDatos) Then Exit Do
                     Case &H1 : Lote(lDatos)
                     Case &H3 : Rpc(lDatos)
-                    Case &H6
-                        Dim r As New Respuesta
-                        r.Done(Respuesta.TOKEN_DONE, Respuesta.DONE_ATTN, 0, 0)
-                        r.Envia(pFlujo, TAMANO_PAQUETE)
                 End Select
             Loop
         Catch ex As IOException
@@ -221,53 +217,32 @@ Class Sesion
         r.Done(aTokenDone, If(lFilas >= 0, Respuesta.DONE_COUNT, 0), 0, Math.Max(lFilas, 0))
     End Sub
 
-    ' One RPC parameter: name, status, TYPE_INFO and value, for the types SqlClient sends here.
+    ' One RPC parameter: name, status, TYPE_INFO and value, for the types the program sends:
+    ' int, datetime, varchar and nvarchar.
     Private Shared Function Parametro(aDatos As Byte(), ByRef aPos As Integer) As MySqlParameter
         Dim lNombre As String = Encoding.Unicode.GetString(aDatos, aPos + 1, aDatos(aPos) * 2)
         aPos += 1 + aDatos(aPos) * 2 + 1
         Dim lTipo As Byte = aDatos(aPos)
         Dim oValor As Object = DBNull.Value
         Select Case lTipo
-            Case &H26, &H68, &H6D, &H6F ' INTN, BITN, FLTN, DATETIMEN
+            Case &H26, &H6F ' INTN, DATETIMEN
                 Dim n As Integer = aDatos(aPos + 2)
                 aPos += 3
                 If n > 0 Then
-                    Select Case lTipo
-                        Case &H26 : oValor = If(n = 1, CLng(aDatos(aPos)), If(n = 2, BitConverter.ToInt16(aDatos, aPos), If(n = 4, BitConverter.ToInt32(aDatos, aPos), BitConverter.ToInt64(aDatos, aPos))))
-                        Case &H68 : oValor = aDatos(aPos) <> 0
-                        Case &H6D : oValor = If(n = 4, CDbl(BitConverter.ToSingle(aDatos, aPos)), BitConverter.ToDouble(aDatos, aPos))
-                        Case &H6F
-                            oValor = If(n = 4, New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(aDatos, aPos)).AddMinutes(BitConverter.ToUInt16(aDatos, aPos + 2)),
-                                        New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(aDatos, aPos)).AddMilliseconds(Math.Round(BitConverter.ToInt32(aDatos, aPos + 4) / 0.3)))
-                    End Select
+                    If lTipo = &H26 Then
+                        oValor = If(n = 4, BitConverter.ToInt32(aDatos, aPos), BitConverter.ToInt64(aDatos, aPos))
+                    Else
+                        ' Days since 1900, then three-hundredths of a second.
+                        oValor = New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(aDatos, aPos)).AddMilliseconds(Math.Round(BitConverter.ToInt32(aDatos, aPos + 4) / 0.3))
+                    End If
                     aPos += n
                 End If
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD ' varchar, char, nvarchar, nchar, varbinary, binary
-                Dim lBinario As Boolean = lTipo = &HA5 OrElse lTipo = &HAD
-                Dim lMaximo As Integer = BitConverter.ToUInt16(aDatos, aPos + 1)
-                aPos += 3 + If(lBinario, 0, 5)
-                Dim lBytes As Byte() = Nothing
-                If lMaximo = &HFFFF Then
-                    ' PLP: total length, then chunks until one of length 0.
-                    Dim lTotal As Long = BitConverter.ToInt64(aDatos, aPos)
-                    aPos += 8
-                    If lTotal <> -1 Then
-                        Dim lTrozos As New MemoryStream
-                        Do
-                            Dim n As Integer = BitConverter.ToInt32(aDatos, aPos)
-                            lTrozos.Write(aDatos, aPos + 4, n)
-                            aPos += 4 + n
-                            If n = 0 Then Exit Do
-                        Loop
-                        lBytes = lTrozos.ToArray()
-                    End If
-                Else
-                    Dim n As Integer = BitConverter.ToUInt16(aDatos, aPos)
-                    aPos += 2
-                    If n <> &HFFFF Then lBytes = aDatos.Skip(aPos).Take(n).ToArray() : aPos += n
-                End If
-                If lBytes IsNot Nothing Then
-                    oValor = If(lBinario, lBytes, If(lTipo = &HE7 OrElse lTipo = &HEF, Encoding.Unicode, Encoding.GetEncoding(1252)).GetString(lBytes))
+            Case &HA7, &HE7 ' varchar, nvarchar: maximum length and collation, then length and bytes.
+                Dim n As Integer = BitConverter.ToUInt16(aDatos, aPos + 8)
+                aPos += 10
+                If n <> &HFFFF Then
+                    oValor = If(lTipo = &HE7, Encoding.Unicode, Encoding.GetEncoding(1252)).GetString(aDatos, aPos, n)
+                    aPos += n
                 End If
             Case Else
                 Throw New NotSupportedException("Parameter type 0x" & lTipo.ToString("X2") & " of " & lNombre)

@@ -3,7 +3,7 @@ Imports System.Data.Common
 Imports MySqlConnector
 
 Class Respuesta
-    Public Const DONE_MORE As Integer = &H1, DONE_ERROR As Integer = &H2, DONE_COUNT As Integer = &H10, DONE_ATTN As Integer = &H20
+    Public Const DONE_MORE As Integer = &H1, DONE_ERROR As Integer = &H2, DONE_COUNT As Integer = &H10
     Public Const TOKEN_DONE As Byte = &HFD, TOKEN_DONEPROC As Byte = &HFE, TOKEN_DONEINPROC As Byte = &HFF
     Public Const TOKEN_ERROR As Byte = &HAA, TOKEN_INFO As Byte = &HAB
 

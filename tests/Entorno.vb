@@ -1,3 +1,4 @@
+Imports System.Configuration
 Imports System.Data.SqlClient
 Imports System.Reflection
 Imports System.ServiceProcess
@@ -28,6 +29,7 @@ Public MustInherit Class Entorno
     Protected Sub New()
         File.Copy("Tests.dll.config", "Ahora_Impresion.exe.config", True)
         File.WriteAllText(ServiceController.Fichero, General.DameValorNodo("ServiceName") & "=Stopped")
+        File.Delete(ComoElPrograma(My.Settings).LocalUserConfigFilename)
         My.Settings.FormDefecto = "FACTURAS"
         Dim oCn As AhoraConexion = Conecta()
         Assert.True(oCn.ExecuteSql(FilasIniciales))
@@ -39,6 +41,16 @@ Public MustInherit Class Entorno
         Dim sErr As String = ""
         Assert.True(oCn.Conectar(sErr), sErr)
         Return oCn
+    End Function
+
+    ' Points aSettings at the program's config file, as the program started here reads and writes
+    ' them (Mono's settings provider takes the entry assembly's, which the test host has not), and
+    ' gives the files it uses, the user's among them.
+    Friend Shared Function ComoElPrograma(aSettings As My.MySettings) As ExeConfigurationFileMap
+        Dim oProveedor As Object = GetType(LocalFileSettingsProvider).GetField("impl", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(aSettings.Providers("LocalFileSettingsProvider"))
+        oProveedor.GetType().GetMethod("CreateExeMap", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oProveedor, Nothing)
+        ComoElPrograma = oProveedor.GetType().GetField("exeMapCurrent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oProveedor)
+        ComoElPrograma.ExeConfigFilename = Path.GetFullPath("Ahora_Impresion.exe.config")
     End Function
 
     ' The first column of the first row, with the values as parameters @p0, @p1...

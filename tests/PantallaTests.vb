@@ -69,7 +69,10 @@ Public Class PantallaTests
         Using oDialogos As New Dialogos, oPantalla As Pantalla = Abre()
             Dim oVer = CType(oPantalla.mnu_Main.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Ver"), ToolStripMenuItem)
             oVer.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Pedidos").PerformClick()
-            Assert.Equal("PEDIDOS", My.Settings.FormDefecto)
+            ' What the next start reads.
+            Dim oSiguiente As New My.MySettings
+            ComoElPrograma(oSiguiente)
+            Assert.Equal("PEDIDOS", oSiguiente.FormDefecto)
             Assert.Equal("Pedidos", oPantalla.lblModulo.Text)
             Assert.Equal({201}, Filas(oPantalla.grdFacturas).Select(Function(r) CInt(r("IdDocObjeto"))))
         End Using

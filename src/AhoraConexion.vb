@@ -121,8 +121,8 @@ Public Class AhoraConexion
         Try
             If (Not pCn Is Nothing) Then
                 pCn.Close()
+                RemoveHandler pCn.InfoMessage, AddressOf OnInfoMessage
             End If
-            RemoveHandler pCn.InfoMessage, AddressOf OnInfoMessage
             Desconectar = True
         Catch ex As Exception
             aErr = ex.Message.ToString
@@ -153,6 +153,7 @@ Public Class AhoraConexion
             lCmd.CommandTimeout = 0 'Sin tiempo
             lCmd.Parameters.AddRange(lParam)
 
+            InfoMessage = Nothing
             Try
                 lCmd.ExecuteNonQuery()
             Catch oEx As SqlException
@@ -224,6 +225,7 @@ Public Class AhoraConexion
             lCmd.Connection = pCn
             lCmd.Parameters.Add(lParam(0))
 
+            InfoMessage = Nothing
             Try
                 lCmd.ExecuteNonQuery()
             Catch oEx As SqlException
@@ -240,7 +242,7 @@ Public Class AhoraConexion
                 If CInt(lParam(0).Value) <> 0 Then
                     Return True
                 Else
-                    aErr = "Error al Ejecutar el procedimiento " & aProcedimiento
+                    aErr = "Error al Ejecutar el procedimiento " & aProcedimiento & aErr
                 End If
             End If
         Catch ex As Exception
@@ -373,9 +375,9 @@ Public Class AhoraConexion
                 If (Not IsBlank(InfoMessage)) Then
                     InfoMessage += vbNewLine
                 End If
-                ' Each message becomes "procedure : message" and is appended, so text keeps
-                ' accumulating across calls until the parameterless overload resets it.
-                InfoMessage += args.Errors(lCont).Procedure + " : " + args.Errors(lCont).Message + vbNewLine
+                ' Each message becomes "procedure : message" and is appended; each procedure call
+                ' starts from none.
+                InfoMessage += args.Errors(lCont).Procedure + " : " + args.Errors(lCont).Message
             Next
         End If
     End Sub

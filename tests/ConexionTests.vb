@@ -34,6 +34,12 @@ Public Class ConexionTests
         Assert.True(oCn.EjecutaStoredProcedure("pEmpresa_Firma_Configurar", lFirma, sErr))
         Assert.Equal("Firma Ñ", oCn.DameValorCampo("SELECT Certificado FROM Empresa WHERE IdEmpresa = 1"))
 
+        ' A warning is reported by its own call alone.
+        oCn.ExecuteSql("CREATE OR REPLACE PROCEDURE pAviso() SIGNAL SQLSTATE '01000' SET MESSAGE_TEXT = 'Aviso de prueba'")
+        Assert.False(oCn.EjecutaStoredProcedure("pAviso", lParam, sErr))
+        Assert.True(oCn.EjecutaStoredProcedure("pObjetos_Envios_Electronicos_Comprobar", sErr))
+        sErr = ""
+
         Valor("UPDATE eFactura_Objetos_Configuracion SET Habilitado = 0")
         Assert.False(oCn.EjecutaStoredProcedure("pObjetos_Envios_Electronicos_Comprobar", lParam, sErr))
         Assert.Equal("Error al Ejecutar el procedimiento pObjetos_Envios_Electronicos_Comprobar" & vbNewLine, sErr)
@@ -42,9 +48,9 @@ Public Class ConexionTests
         Assert.False(oCn.EjecutaStoredProcedure("pNoExiste", lParam, sErr))
         Assert.EndsWith("Could not find stored procedure 'pNoExiste'.", sErr)
 
-        oCn.ExecuteSql("CREATE OR REPLACE PROCEDURE pAviso() SIGNAL SQLSTATE '01000' SET MESSAGE_TEXT = 'Aviso de prueba'")
         Assert.False(oCn.EjecutaStoredProcedure("pAviso", sErr))
-        Assert.Equal("pAviso : Aviso de prueba" & vbNewLine, sErr)
+        Assert.Equal("pAviso : Aviso de prueba", sErr)
+        sErr = ""
         Assert.True(oCn.EjecutaStoredProcedure("pObjetos_Envios_Electronicos_Comprobar", sErr) = False)
         Assert.Equal("Error al Ejecutar el procedimiento pObjetos_Envios_Electronicos_Comprobar", sErr)
     End Sub

@@ -21,9 +21,9 @@ Module General
         settings.Indent = True
 
         Dim xmla As XmlDocument = New XmlDocument()
-        ' A relative path resolves against the current working directory, not the application
-        ' folder used by DameValorNodo.
-        xmla.Load(configFile)
+        ' The same file that DameValorNodo reads, in the application folder.
+        Dim aFile As String = IO.Path.Combine(My.Application.Info.DirectoryPath, configFile)
+        xmla.Load(aFile)
         Dim root As XmlNode = xmla.DocumentElement
         For Each second As XmlNode In root.ChildNodes
             For Each third As XmlNode In second.ChildNodes
@@ -37,7 +37,8 @@ Module General
                             If aValor = "" Then
                                 fourth.ChildNodes(0).InnerText = ""
                             End If
-                            xmla.Save(configFile)
+                            xmla.Save(aFile)
+                            GuardaValorNodo = True
                             GoTo FIN
                         End If
                     Next

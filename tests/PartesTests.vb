@@ -89,8 +89,17 @@ Public Class PartesTests
 
     <Fact>
     Sub General_lee_y_guarda_los_nodos_del_config()
-        Assert.True(General.GuardaValorNodo("ServiceName", "OtroServicio") = False)
+        Assert.True(General.GuardaValorNodo("ServiceName", "OtroServicio"))
         Assert.Equal("OtroServicio", General.DameValorNodo("ServiceName"))
+        ' Started from another folder, it saves the file that it reads.
+        Dim sCarpeta As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Path.GetTempPath()
+        Try
+            General.GuardaValorNodo("ServiceName", "Desde otra carpeta")
+        Finally
+            Environment.CurrentDirectory = sCarpeta
+        End Try
+        Assert.Equal("Desde otra carpeta", General.DameValorNodo("ServiceName"))
         General.GuardaValorNodo("NoExiste", "x")
         Assert.Equal("", General.DameValorNodo("NoExiste"))
         Assert.Equal("efactura@localhost", Xml.Linq.XDocument.Load("Ahora_Impresion.exe.config").Descendants("smtp").Single().Attribute("from").Value)

@@ -566,10 +566,6 @@ Public Class Pantalla
             Dim i As Integer
             Dim lServicioNoEncontrado As Boolean = True
 
-            ' Each ImageList lookup returns a new image, so the current one is disposed before it
-            ' is replaced.
-            Icono.Image.Dispose()
-
             If Not IsBlank(pServidor_Servicio) Then
                 lServicios = ServiceController.GetServices(pServidor_Servicio.ToString())
             Else
@@ -590,6 +586,9 @@ Public Class Pantalla
 
                     Application.DoEvents()
 
+                    ' Each ImageList lookup returns a new image, so the current one is disposed as
+                    ' it is replaced.
+                    Icono.Image.Dispose()
                     Icono.Image = ImageList1.Images(1)
                     lbServicio.Text = "Servicio Funcionando"
                     btnDetener.Enabled = True
@@ -621,8 +620,6 @@ Public Class Pantalla
             Dim i As Integer
             Dim lServicioNoEncontrado As Boolean = True
 
-            Icono.Image.Dispose()
-
             If Not IsBlank(pServidor_Servicio) Then
                 lServicios = ServiceController.GetServices(pServidor_Servicio.ToString())
             Else
@@ -639,6 +636,7 @@ Public Class Pantalla
 
                     Application.DoEvents()
 
+                    Icono.Image.Dispose()
                     Icono.Image = ImageList1.Images(0)
                     lbServicio.Text = "Servicio Detenido"
                     btnDetener.Enabled = False

@@ -114,17 +114,30 @@ Public Class PantallaTests
 
     <Fact>
     Sub Iniciar_y_Detener_cambian_el_servicio()
+        Dim sServicio As String = General.DameValorNodo("ServiceName")
         Using oDialogos As New Dialogos, oPantalla As Pantalla = Abre()
+            ' Started elsewhere since the window loaded: the service refuses, and the icon stays.
+            File.WriteAllText(ServiceController.Fichero, sServicio & "=Running")
+            oPantalla.btnIniciar.PerformClick()
+            Assert.Equal(oPantalla.ImageList1.ImageSize, oPantalla.Icono.Image.Size)
+
+            File.WriteAllText(ServiceController.Fichero, sServicio & "=Stopped")
             oPantalla.btnIniciar.PerformClick()
             Assert.Equal(ServiceControllerStatus.Running, ServiceController.GetServices().Single().Status)
             Assert.Equal("Servicio Funcionando", oPantalla.lbServicio.Text)
             Assert.False(oPantalla.btnEnviar.Enabled)
 
+            File.WriteAllText(ServiceController.Fichero, sServicio & "=Stopped")
+            oPantalla.btnDetener.PerformClick()
+            Assert.Equal(oPantalla.ImageList1.ImageSize, oPantalla.Icono.Image.Size)
+
+            File.WriteAllText(ServiceController.Fichero, sServicio & "=Running")
             oPantalla.btnDetener.PerformClick()
             Assert.Equal(ServiceControllerStatus.Stopped, ServiceController.GetServices().Single().Status)
             Assert.Equal("Servicio Detenido", oPantalla.lbServicio.Text)
             Assert.True(oPantalla.btnEnviar.Enabled)
-            Assert.Equal({"Servicio: Servicio iniciado", "Servicio: Servicio detenido"}, oDialogos.Mensajes)
+            Assert.Equal({"Error btnIniciar_Click: Cannot start service " & sServicio & " on computer '.'.", "Servicio: Servicio iniciado",
+                          "Error btnDetener_Click: Cannot stop " & sServicio & " service on computer '.'.", "Servicio: Servicio detenido"}, oDialogos.Mensajes)
         End Using
     End Sub
 

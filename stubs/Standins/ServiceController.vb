@@ -40,11 +40,15 @@ Namespace System.ServiceProcess
             Return GetServices()
         End Function
 
+        ''' <summary>As the service control manager, refuses to start a service that is already running.</summary>
         Public Sub Start()
+            If LeeServicios()(ServiceName) = ServiceControllerStatus.Running Then Throw New InvalidOperationException("Cannot start service " & ServiceName & " on computer '.'.")
             GuardaEstado(ServiceControllerStatus.Running)
         End Sub
 
+        ''' <summary>As the service control manager, refuses to stop a service that is not started.</summary>
         Public Sub [Stop]()
+            If LeeServicios()(ServiceName) = ServiceControllerStatus.Stopped Then Throw New InvalidOperationException("Cannot stop " & ServiceName & " service on computer '.'.")
             GuardaEstado(ServiceControllerStatus.Stopped)
         End Sub
 

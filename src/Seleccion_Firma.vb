@@ -86,7 +86,7 @@ Public Class Seleccion_Firma
         Dim strMensaje As String = ""
 
         ' Only the common name is stored, so certificates sharing a name cannot be told apart.
-        Firma = grdFirmas.CurrentRow.Cells.Item("Firma").Value.ToString()
+        If grdFirmas.CurrentRow IsNot Nothing Then Firma = grdFirmas.CurrentRow.Cells.Item("Firma").Value.ToString()
 
         If (IsBlank(Firma)) Then
             MsgBox("Debes de seleccionar una firma", MsgBoxStyle.Information, "Selección")

@@ -64,6 +64,16 @@ Public Class FirmaTests
                                End Sub)
         Assert.Equal("Firma: ¿Deseas vincular la firma ""Firma Vigente"" a la empresa ""Empresa Uno""?", lMensajes.Single())
         Assert.Equal("Firma Vigente", Valor("SELECT Certificado FROM vEmpresa_Certificados WHERE IdEmpresa = @p0", 1))
+
+        ' With no row chosen it asks for one.
+        Dim oFallo As Exception = Nothing
+        lMensajes = Dialogo(1, Sub(f)
+                                   f.grdFirmas.CurrentCell = Nothing
+                                   oFallo = Record.Exception(Sub() f.CmdAsignar.PerformClick())
+                                   f.cmdCerrar.PerformClick()
+                               End Sub)
+        Assert.Null(oFallo)
+        Assert.Equal("Selección: Debes de seleccionar una firma", lMensajes.Single())
     End Sub
 
     <Fact>

@@ -340,6 +340,7 @@ Public Class SharedUtils
             End If
 
         Catch ex As Exception
+            aError = (ex.ToString)
             Return False
 
         End Try
@@ -396,7 +397,8 @@ Public Class SharedUtils
             End If
 
 
-            dir_ZipDirectory = Tempruta.Substring(0, Tempruta.LastIndexOf("\"))
+            ' The zip goes beside the temporary folder that holds the files.
+            dir_ZipDirectory = dir_tempDirectory.Substring(0, dir_tempDirectory.LastIndexOf("\"))
             If dir_ZipDirectory.EndsWith("\") Then
                 dir_ZipDirectory = dir_ZipDirectory & zipFileName
             Else
@@ -422,6 +424,7 @@ Public Class SharedUtils
             Return True
 
         Catch ex As Exception
+            aError = (ex.ToString)
             Return False
 
         End Try

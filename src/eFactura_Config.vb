@@ -50,6 +50,7 @@ Public Class eFactura_Config
         Dim strError As String = ""
         Try
             rs = pCn.OpenDataTable("SELECT IdEmpresa, Empresa, Certificado FROM vEmpresa_Certificados", strError)
+            If strError <> "" Then Throw New Exception(strError)
 
             grdFirmas.DataSource = rs
             grdFirmas.Columns(0).Width = 50
@@ -129,10 +130,14 @@ Public Class eFactura_Config
             txtPsw.Text = General.DameValorNodo("Password")
 
             If Not General.IsBlank(txtBD.Text) Then
+                If pCn IsNot Nothing Then pCn.Desconectar(strError)
                 pCn = New AhoraConexion(txtServidor.Text, txtBD.Text, txtUsuario.Text, txtPsw.Text)
                 If pCn.Conectar(strError) Then
                     CargaGrid()
                     CargaCombos()
+                Else
+                    ' Not connected: Aceptar connects again, and tells why it fails.
+                    pCn = Nothing
                 End If
 
                 txtFrecuencia.Text = General.DameValorNodo("Frecuencia")
@@ -183,6 +188,7 @@ Public Class eFactura_Config
         Dim strError As String = ""
         Try
             If Not General.IsBlank(txtServidor.Text) Then
+                If pCn IsNot Nothing Then pCn.Desconectar(strError)
                 pCn = New AhoraConexion(txtServidor.Text, txtBD.Text, txtUsuario.Text, txtPsw.Text)
                 If Not pCn.Conectar(strError) Then
                     MsgBox(strError, MsgBoxStyle.Critical, "Conexión")

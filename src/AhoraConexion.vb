@@ -73,7 +73,7 @@ Public Class AhoraConexion
         End Get
     End Property
 
-    Public ReadOnly Property IdEmpeado() As Integer
+    Public ReadOnly Property IdEmpleado() As Integer
         Get
             Return pIdEmpleado
         End Get
@@ -82,7 +82,6 @@ Public Class AhoraConexion
     Public Function Conectar(ByRef aErr As String) As Boolean
         Dim lConexion As String
         Dim lRet As Boolean
-        Dim lSQL As String = ""
         Try
             'Validamos que esten los parametros
             If IsBlank(pSrv) Then Throw New Exception("No se especifico ningun servidor")
@@ -111,7 +110,7 @@ Public Class AhoraConexion
 
             lRet = True
         Catch ex As Exception
-            aErr = ex.Message.ToString
+            aErr = ex.Message
             lRet = False
         End Try
         Return lRet
@@ -125,7 +124,7 @@ Public Class AhoraConexion
             End If
             Desconectar = True
         Catch ex As Exception
-            aErr = ex.Message.ToString
+            aErr = ex.Message
             Desconectar = False
         End Try
     End Function
@@ -180,9 +179,7 @@ Public Class AhoraConexion
                 End If
             End If
         Catch ex As Exception
-            Dim lMensage As String = "Error:" & vbNewLine
-
-            lMensage = ex.Message
+            Dim lMensage As String = ex.Message
 
             Dim lInterior As Exception = ex.InnerException
             Dim xNivel As Integer = 1
@@ -246,7 +243,7 @@ Public Class AhoraConexion
                 End If
             End If
         Catch ex As Exception
-            aErr = ex.Message.ToString
+            aErr = ex.Message
             Return False
         Finally
             If lCmd IsNot Nothing Then
@@ -258,7 +255,6 @@ Public Class AhoraConexion
 
     Public Function ExecuteSql(ByVal aSql As String, Optional ByRef aErr As String = Nothing) As Boolean
         Dim lCmd As SqlCommand = Nothing
-        Dim lRet As String = ""
         Try
 
             lCmd = New SqlCommand(aSql, pCn) : lCmd.CommandType = CommandType.Text
@@ -319,7 +315,7 @@ Public Class AhoraConexion
             ' Only the first result set is returned; any further ones are discarded.
             Return lDS.Tables(0)
         Catch ex As Exception
-            aErr = ex.Message.ToString
+            aErr = ex.Message
             Return Nothing
         Finally
             If lDA IsNot Nothing Then lDA.Dispose()
@@ -385,6 +381,6 @@ Public Class AhoraConexion
     Private Function IsBlank(ByVal aValue As Object) As Boolean
         ' True for Nothing, DBNull or any value whose text is empty; the short-circuit keeps
         ' ToString from running on Nothing.
-        Return Not (Not IsDBNull(aValue) AndAlso Not IsNothing(aValue)) OrElse aValue.ToString() = ""
+        Return IsDBNull(aValue) OrElse IsNothing(aValue) OrElse aValue.ToString() = ""
     End Function
 End Class

@@ -53,7 +53,7 @@ Public Class Pantalla
             ' reached, the local machine's services are listed instead, so the form still opens.
             If Not IsBlank(pServidor_Servicio) Then
                 Try
-                    lServicios = ServiceController.GetServices(pServidor_Servicio.ToString())
+                    lServicios = ServiceController.GetServices(pServidor_Servicio)
                 Catch ex As Exception
                     MsgBox("Error accediendo al servidor de servicio especificado - no se utilizará el servicio", MsgBoxStyle.Critical, "Error")
                     lServicios = ServiceController.GetServices()
@@ -125,7 +125,7 @@ Public Class Pantalla
     ''' so the service lookup falls back to the local machine.
     ''' </summary>
     Sub Inicializa_Settings()
-        Dim sSQL As String = ""
+        Dim sErr As String = ""
 
         Try
             pNombre_Servicio = General.DameValorNodo("ServiceName")
@@ -141,9 +141,9 @@ Public Class Pantalla
             If Not IsBlank(pServer) Then
                 pAhora_Conexion = New AhoraConexion(pServer, pBBDD, pUser, pPassword)
 
-                ' Conectar returns the error text in sSQL, which is then shown in the message.
-                If Not pAhora_Conexion.Conectar(sSQL) Then
-                    MsgBox("Error conectando a base de datos: " & sSQL, MsgBoxStyle.Critical, "Error")
+                ' Conectar returns the error text in sErr, which is then shown in the message.
+                If Not pAhora_Conexion.Conectar(sErr) Then
+                    MsgBox("Error conectando a base de datos: " & sErr, MsgBoxStyle.Critical, "Error")
                     Exit Sub
                 End If
 
@@ -201,14 +201,14 @@ Public Class Pantalla
     ''' </summary>
     Sub CargaMenu()
         Dim oRs As New DataTable
-        Dim sSQL As String = ""
+        Dim sErr As String = ""
 
 
         Try
             If pAhora_Conexion IsNot Nothing Then
 
 
-                oRs = pAhora_Conexion.OpenDataTable("SELECT Objeto, Descrip FROM eFactura_Objetos_Configuracion WHERE Habilitado = 1 ORDER BY Objeto", sSQL)
+                oRs = pAhora_Conexion.OpenDataTable("SELECT Objeto, Descrip FROM eFactura_Objetos_Configuracion WHERE Habilitado = 1 ORDER BY Objeto", sErr)
 
 
                 If oRs.Rows.Count = 0 Then Exit Sub
@@ -292,7 +292,7 @@ Public Class Pantalla
         ' stale rows.
         Dim rsTemp As New DataTable
         Dim rsModulo As New DataTable
-        Dim sSQL As String = ""
+        Dim sErr As String = ""
 
         Try
 
@@ -308,8 +308,8 @@ Public Class Pantalla
                 If Not pAhora_Conexion Is Nothing Then
                     ' The check procedure runs before each load. If it fails, nothing else is
                     ' loaded.
-                    If Not pAhora_Conexion.EjecutaStoredProcedure("pObjetos_Envios_Electronicos_Comprobar", Param_SP, sSQL) Then
-                        MsgBox("Error comprobando objetos a enviar." & sSQL, MsgBoxStyle.Critical, "Comprobar")
+                    If Not pAhora_Conexion.EjecutaStoredProcedure("pObjetos_Envios_Electronicos_Comprobar", Param_SP, sErr) Then
+                        MsgBox("Error comprobando objetos a enviar." & sErr, MsgBoxStyle.Critical, "Comprobar")
                         Exit Sub
                     End If
                 End If
@@ -321,7 +321,7 @@ Public Class Pantalla
                 lblModulo.Text = slMenu(My.Settings.FormDefecto)
 
                 '   obtenemos la configuración del grid
-                rsModulo = pAhora_Conexion.OpenDataTable("SELECT XMLConfiguracion FROM eFactura_Objetos_Configuracion WHERE Objeto = '" & Replace(My.Settings.FormDefecto, "'", "''") & "'", sSQL)
+                rsModulo = pAhora_Conexion.OpenDataTable("SELECT XMLConfiguracion FROM eFactura_Objetos_Configuracion WHERE Objeto = '" & Replace(My.Settings.FormDefecto, "'", "''") & "'", sErr)
 
                 ' The XML layout is optional. A missing row or a NULL value leaves xmlDoc as
                 ' Nothing, and the columns keep the default layout from data binding.
@@ -335,7 +335,7 @@ Public Class Pantalla
                 End If
 
 
-                rsTemp = pAhora_Conexion.OpenDataTable("EXEC peFactura_Envios " & My.Settings.FormDefecto, sSQL)
+                rsTemp = pAhora_Conexion.OpenDataTable("EXEC peFactura_Envios " & My.Settings.FormDefecto, sErr)
 
 
                 ' A Nothing result is treated as a failure of the module's view, not as an empty
@@ -449,8 +449,8 @@ Public Class Pantalla
         Dim sModulo As String = ""
         Dim lIdDocObjeto As Integer
         Dim rsTemp As New DataTable
+        Dim sErr As String = ""
         Dim sSQL As String = ""
-        Dim Str As String = ""
 
         Try
 
@@ -463,15 +463,15 @@ Public Class Pantalla
             If Not IsBlank(sModulo) Then
                 ' Errors stored with IdDocObjeto = 0 belong to the whole module and are listed for
                 ' every document of that module.
-                Str = "SELECT IdError as Error, Descrip AS Descripción, Numero AS Reintentos, Fecha_Hora AS 'Fecha y hora' FROM Envios_Mail_Pendientes_Errores WHERE Objeto ='" & Replace(sModulo, "'", "''") & "' AND (IdDocObjeto = 0 OR IdDocObjeto=" & lIdDocObjeto & ")"
+                sSQL = "SELECT IdError as Error, Descrip AS Descripción, Numero AS Reintentos, Fecha_Hora AS 'Fecha y hora' FROM Envios_Mail_Pendientes_Errores WHERE Objeto ='" & Replace(sModulo, "'", "''") & "' AND (IdDocObjeto = 0 OR IdDocObjeto=" & lIdDocObjeto & ")"
             Else
                 ' This keeps the same column list, so the width settings below still find columns
                 ' 0 and 1.
-                Str = "SELECT IdError as Error, Descrip AS Descripción, Numero AS Reintentos, Fecha_Hora AS 'Fecha y hora' FROM Envios_Mail_Pendientes_Errores WHERE Objeto ='' AND IdDocObjeto=-1"
+                sSQL = "SELECT IdError as Error, Descrip AS Descripción, Numero AS Reintentos, Fecha_Hora AS 'Fecha y hora' FROM Envios_Mail_Pendientes_Errores WHERE Objeto ='' AND IdDocObjeto=-1"
             End If
 
 
-            rsTemp = pAhora_Conexion.OpenDataTable(Str, sSQL)
+            rsTemp = pAhora_Conexion.OpenDataTable(sSQL, sErr)
 
             grdErrores.DataSource = rsTemp
             ' Indexes 0 and 1 are Error and Descripción, following the SELECT order.
@@ -567,7 +567,7 @@ Public Class Pantalla
             Dim lServicioNoEncontrado As Boolean = True
 
             If Not IsBlank(pServidor_Servicio) Then
-                lServicios = ServiceController.GetServices(pServidor_Servicio.ToString())
+                lServicios = ServiceController.GetServices(pServidor_Servicio)
             Else
                 lServicios = ServiceController.GetServices()
             End If
@@ -621,7 +621,7 @@ Public Class Pantalla
             Dim lServicioNoEncontrado As Boolean = True
 
             If Not IsBlank(pServidor_Servicio) Then
-                lServicios = ServiceController.GetServices(pServidor_Servicio.ToString())
+                lServicios = ServiceController.GetServices(pServidor_Servicio)
             Else
                 lServicios = ServiceController.GetServices()
             End If

@@ -39,8 +39,7 @@ Public Class Seleccion_Firma
     End Sub
     ' Carga de los certificados del sistema
     Public Sub CargaCertificados(ByVal aCertificado As String)
-        Dim Firma As String = ""
-        Dim Contenido As Integer
+        Dim i As Integer
 
         SBUtils.SetLicenseKey("YOUR-SECUREBLACKBOX-LICENSE-KEY")
 
@@ -60,10 +59,10 @@ Public Class Seleccion_Firma
             SystemStore.SystemStores.Add("MY")
         Finally
             SystemStore.SystemStores.EndUpdate()
-            For Contenido = 0 To SystemStore.Count - 1
+            For i = 0 To SystemStore.Count - 1
                 ' The values go in designer column order, Caducidad then Firma. The click handlers
                 ' read the cells by those column names.
-                grdFirmas.Rows.Add(SystemStore.Certificates(Contenido).ValidTo, SystemStore.Certificates(Contenido).SubjectName.CommonName)
+                grdFirmas.Rows.Add(SystemStore.Certificates(i).ValidTo, SystemStore.Certificates(i).SubjectName.CommonName)
             Next
 
         End Try
